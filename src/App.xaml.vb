@@ -1,0 +1,4 @@
+Imports System.Windows
+
+Partial Public Class Application
+End Class
