@@ -98,11 +98,11 @@ Partial Public Class MainWindow
     '録音プロセス
     Private Sub RecordAudioGo(ByVal mykinectSensor As KinectSensor)
 
-        ' If no sensor is chosen, FinishedRecording is never reached, so the play button stays
-        ' disabled and the recording text stays on screen.
+        ' If no sensor is chosen, nothing is recorded, but the UI is still told that recording ended.
         If mykinectSensor Is Nothing Then
 
             ' オーディオを収集するKinectSensorが認識されていない場合は制御を戻します。
+            FinishedRecording()
             Return
 
         End If
@@ -187,7 +187,7 @@ Partial Public Class MainWindow
     Private Sub playButton_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles playButton.Click
 
         '再生タイマーを停止する(2016/03)
-        myTimer.Stop()
+        If myTimer IsNot Nothing Then myTimer.Stop()
 
         '再生ボタンを押せない状態にする
         playButton.IsEnabled = False
