@@ -108,7 +108,7 @@ Partial Public Class MainWindow
         End If
 
         '録音ファイル容量設定
-        Dim byteRate As Integer = Fix(no) * 2 * 16000
+        Dim byteRate As Integer = no * 2 * 16000
 
         ' Kinectデバイスから収集されたオーディオデータを保存するために、
         ' WAVフォーマットのバッファーを確保します。
