@@ -108,7 +108,7 @@ Partial Public Class MainWindow
         End If
 
         '録音ファイル容量設定
-        Dim byteRate As Integer = no * 2 * 16000
+        Dim dataLength As Integer = no * 2 * 16000
 
         ' Kinectデバイスから収集されたオーディオデータを保存するために、
         ' WAVフォーマットのバッファーを確保します。
@@ -119,7 +119,7 @@ Partial Public Class MainWindow
         Using outFile As FileStream = New FileStream(recordedFileName, FileMode.Create)
 
             '録音ファイル出力
-            AudioRecord.KinectAudioRecord.WriteWavHeader(outFile, byteRate)
+            AudioRecord.KinectAudioRecord.WriteWavHeader(outFile, dataLength)
 
             ' KinectSensor.AudioSourceからオーディオデータを読み込むストリームオブジェクトを取得します。
             Using audioStream As Stream = mykinectSensor.AudioSource.Start()
@@ -132,9 +132,9 @@ Partial Public Class MainWindow
                 ' バッファーに読み込み、ファイルへ書き込みを繰り返す。
                 count = audioStream.Read(waveBuffer, 0, waveBuffer.Length)
                 ' The loop ends when the stream returns no bytes or when readCount reaches
-                ' byteRate. Each chunk is written whole before the check, so the file can run up
-                ' to 1023 bytes past byteRate.
-                While count > 0 AndAlso readCount < byteRate
+                ' dataLength. Each chunk is written whole before the check, so the file can run up
+                ' to 1023 bytes past dataLength.
+                While count > 0 AndAlso readCount < dataLength
 
                     outFile.Write(waveBuffer, 0, count)
 
